@@ -23,8 +23,8 @@ Module modMain
     ''' <param name="lpWindowName">ウィンドウ名</param>
     ''' <returns>見つかったウィンドウのハンドル</returns>
     Private Declare Auto Function FindWindow Lib "user32.dll" Alias _
-      "FindWindow" (ByVal lpClassName As String, _
-      ByVal lpWindowName As String) As IntPtr
+      "FindWindow" (<MarshalAs(UnmanagedType.LPTStr)> ByVal lpClassName As String, _
+      <MarshalAs(UnmanagedType.LPTStr)> ByVal lpWindowName As String) As IntPtr
 
     ''' <summary>
     ''' ウィンドウにメッセージを送る

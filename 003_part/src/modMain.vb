@@ -30,9 +30,10 @@ Module modMain
     End Sub
 
     Private Sub copyToTarget(ByVal files() As String)
-        ' Needed for the join below: "C:\Store" and "a.txt" give "C:\Store\a.txt".
-        If Not TargetPath.EndsWith("\") Then
-            TargetPath = TargetPath & "\"
+        ' Needed for the join below: "C:\Store" and "a.txt" give "C:\Store\a.txt" (with the host's
+        ' separator, so that the same-place check below also holds for "/tmp/store/a.txt").
+        If Not TargetPath.EndsWith(IO.Path.DirectorySeparatorChar) Then
+            TargetPath = TargetPath & IO.Path.DirectorySeparatorChar
         End If
 
         Dim fileName As String

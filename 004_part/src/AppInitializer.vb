@@ -10,8 +10,8 @@ Module AppInitializer
 
 
     Private Declare Auto Function FindWindow Lib "user32.dll" ( _
-    ByVal lpClassName As String, _
-    ByVal lpWindowName As String) As IntPtr
+    <MarshalAs(UnmanagedType.LPTStr)> ByVal lpClassName As String, _
+    <MarshalAs(UnmanagedType.LPTStr)> ByVal lpWindowName As String) As IntPtr
 
     Declare Auto Function SendMessage Lib "user32.dll" ( _
     ByVal hWnd As IntPtr, _

@@ -117,6 +117,95 @@ Public Class frmInput
         Util.endOf(THIS & "txtCommand_DragDrop")
     End Sub
 
+    ''' <summary>
+    ''' コマンドを実行し、返答をモデルの画像・吹き出し・音声で表示する（frmMain.invokeCommandExecuter のモデルモード版）
+    ''' </summary>
+    Public Sub invokeCommandExecuter(ByVal cmd As String)
+        Util.startOf(THIS & "invokeCommandExecuter")
+        Dim result As ConfigManager.ModelData = CommandExecuter.execute(cmd)
+        Select Case result.Action
+            Case "CMD/終了"
+                AppInitializer.terminate()
+            Case "CMD/表示変更"
+                If frmListView.Visible Then
+                    frmListView.hideForm(False)
+                End If
+                AppInitializer.fLocBefore = AppInitializer.f.Location
+                AppInitializer.fSizeBefore = AppInitializer.f.Size
+                AppInitializer.reStart(True, True, "")
+                Return
+            Case "CMD/エラー"
+                showReply(result)
+                txtCommand.Text = "?" & cmd
+                Me.Activate()
+                txtCommand.Focus()
+                txtCommand.SelectAll()
+                Return
+            Case "CMD/非表示"
+                txtCommand.Text = ""
+                hideAll()
+                If frmListView.Visible Then
+                    frmListView.hideForm(False)
+                End If
+                Return
+            Case "CMD/設定"
+                txtCommand.Text = ""
+                showReply(result)
+                frmConfig.Show()
+                If frmListView.Visible Then
+                    frmListView.hideForm(False)
+                End If
+            Case "CMD/モデル"
+                txtCommand.Text = ""
+                showReply(result)
+                Dim modelName As String = frmModelBrowser.getModelName()
+                If modelName <> "" Then
+                    ' いもうとメーカー終了時と同じく位置を保ったまま読み込み直す
+                    ConfigManager.AppConf("PREF/MODEL") = modelName
+                    ConfigManager.saveAppConfig()
+                    AppInitializer.f.IMProc_OnExit(Me, EventArgs.Empty)
+                    Return
+                End If
+            Case "CMD/タッチメニュー"
+                txtCommand.Text = ""
+                showReply(result)
+                frmListView.Show()
+            Case Else
+                txtCommand.Text = ""
+                showReply(result)
+                If frmListView.Visible Then
+                    frmListView.hideForm(False)
+                End If
+        End Select
+        If ConfigManager.AppConf("PREF/HIDDEN_MODE") = "1" And result.Action <> "CMD/タッチメニュー" Then
+            '完全に隠す設定の場合
+            hideAll()
+        End If
+        Util.endOf(THIS & "invokeCommandExecuter")
+    End Sub
+
+    ''' <summary>返答の画像（StyleTimer の後に main.png へ戻る）、メッセージ、音声を出す</summary>
+    Private Sub showReply(ByVal result As ConfigManager.ModelData)
+        If result.Image <> "" Then
+            AppInitializer.f.setBackground(ConfigManager.Images(result.Image))
+            AppInitializer.f.StyleTimer.Enabled = False
+            AppInitializer.f.StyleTimer.Enabled = True
+            AppInitializer.f.MabatakiTimer.Enabled = False
+        End If
+        frmOutputBack.Show()
+        frmOutput.Show()
+        frmOutput.txtMessage.Text = result.Message
+        ConfigManager.playMedia(result.VoiceFile)
+    End Sub
+
+    Private Sub hideAll()
+        frmOutput.Hide()
+        frmOutputBack.Hide()
+        Me.Hide()
+        frmInputBack.Hide()
+        AppInitializer.f.Hide()
+    End Sub
+
     Private Sub frmInput_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Util.startOf(THIS & "frmInput_Load")
         ' Uses the same offset as frmInputBack, so the box stays over its background.

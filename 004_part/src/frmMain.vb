@@ -261,6 +261,23 @@ Public Class frmMain
         Util.endOf(THIS & System.Reflection.MethodBase.GetCurrentMethod().Name)
     End Sub
 
+    Public Function Register() As Integer
+        Util.startOf(THIS & System.Reflection.MethodBase.GetCurrentMethod().Name)
+        Select Case AppConf("PREF/HOTKEY_MOD")
+            Case "ALT"
+                hotKeyModifiers = MOD_ALT
+            Case "CTRL"
+                hotKeyModifiers = MOD_CONTROL
+            Case "SHIFT"
+                hotKeyModifiers = MOD_SHIFT
+            Case "WIN"
+                hotKeyModifiers = MOD_WIN
+        End Select
+        hotKeyKey = [Enum].Parse(GetType(Keys), AppConf("PREF/HOTKEY_VALUE"), True)
+        hotKeyLParam = New IntPtr(hotKeyModifiers Or (hotKeyKey << 16))
+        Return RegisterHotKey(Me.Handle, hotKeyId, hotKeyModifiers, hotKeyKey)
+    End Function
+
     Public Function Unregister() As Integer
         Util.startOf(THIS & System.Reflection.MethodBase.GetCurrentMethod().Name)
         Return UnregisterHotKey(Me.Handle, hotKeyId)
@@ -409,70 +426,7 @@ Public Class frmMain
                 If c.Command = "[区切り線]" Then
                     ContextMenuStrip1.Items.Add("-")
                 Else
-                    Dim tsmi As New ToolStripMenuItem(c.Command)
-                    ' The $TTPC_ prefixes are checked before any path test, so these commands
-                    ' always get the fixed icons.
-                    If c.ExecutionPath.StartsWith("$TTPC_MODEL") Then
-                        'モデル変更
-                        tsmi.Image = MakerIcon
-                    ElseIf c.ExecutionPath.StartsWith("$TTPC_HIDE") Then
-                        '非表示
-                        tsmi.Image = HideIcon
-                    ElseIf c.ExecutionPath.StartsWith("$TTPC_EXIT") Then
-                        '終了
-                        tsmi.Image = QuitIcon
-                    ElseIf c.ExecutionPath.StartsWith("$TTPC_CHANGE") Then
-                        'シンプルモード切り替え
-                        tsmi.Image = ChangeIcon
-                    ElseIf c.ExecutionPath.StartsWith("$TTPC_EDIT") Then
-                        '編集
-                        tsmi.Image = EditIcon
-                    ElseIf c.ExecutionPath.StartsWith("$TTPC_TOUCH") Then
-                        'タッチメニュー
-                        If SimpleMode Then
-                            tsmi.Image = New Bitmap(AppPath() & "model_simple\icon.ico")
-                        Else
-                            Dim iconPath As String = AppPath() & AppConf("PREF/MODEL") & "\icon.ico"
-                            tsmi.Image = New Icon(iconPath).ToBitmap()
-                        End If
-                    ElseIf c.ExecutionPath.StartsWith("http://") Or c.ExecutionPath.StartsWith("https://") Then
-                        tsmi.Image = InternetIcon
-                    Else
-                        ' Only the part before the first "|" is treated as the path; the rest is
-                        ' ignored for the icon. A leading "@" makes the path relative to the
-                        ' extention folder under AppPath().
-                        Dim checkPath As String = Trim(Split(c.ExecutionPath, "|")(0))
-                        If checkPath.StartsWith("@") Then
-                            '拡張
-                            checkPath = Util.getFullPath(Mid(checkPath, 2), AppPath() & "extention\")
-                        End If
-                        If System.IO.Directory.Exists(checkPath) Then
-                            'フォルダ
-                            tsmi.Image = FolderIcon
-                        Else
-                            ' A path that does not exist and has no ":" is treated as relative and
-                            ' resolved by Util.getFullPath.
-                            If Not System.IO.File.Exists(checkPath) And Not checkPath.Contains(":") Then
-                                'ファイルの場合
-                                checkPath = Util.getFullPath(checkPath, "")
-                            End If
-
-                            If System.IO.File.Exists(checkPath) Then
-                                Try
-                                    ' A failed icon lookup is only logged, and the item is added
-                                    ' without an image.
-                                    tsmi.Image = Icon.ExtractAssociatedIcon(checkPath).ToBitmap()
-                                Catch ex As Exception
-                                    Util.log("アイコンの設定に失敗しました：" & checkPath, "")
-                                End Try
-                            End If
-                        End If
-                    End If
-                    AddHandler tsmi.Click, AddressOf MenuItemClicked
-                    ' Tag holds the path, but MenuItemClicked executes the item's Text, so the
-                    ' command name is what runs.
-                    tsmi.Tag = c.ExecutionPath
-                    ContextMenuStrip1.Items.Add(tsmi)
+                    addMenuItem(c.Command, c.ExecutionPath)
                 End If
             End If
         Next
@@ -496,6 +450,77 @@ Public Class frmMain
             MessageBox.Show("ホットキーが既に登録済みです", "ホットキー登録済み", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1)
         End If
         Util.endOf("frmMain.init")
+    End Sub
+
+    ''' <summary>コマンド1件をコンテキストメニューに加える</summary>
+    Public Sub addMenuItem(ByVal command As String, ByVal path As String)
+        Dim c As ConfigManager.CommandInfo
+        c.Command = command
+        c.ExecutionPath = path
+        Dim tsmi As New ToolStripMenuItem(c.Command)
+        ' The $TTPC_ prefixes are checked before any path test, so these commands
+        ' always get the fixed icons.
+        If c.ExecutionPath.StartsWith("$TTPC_MODEL") Then
+            'モデル変更
+            tsmi.Image = MakerIcon
+        ElseIf c.ExecutionPath.StartsWith("$TTPC_HIDE") Then
+            '非表示
+            tsmi.Image = HideIcon
+        ElseIf c.ExecutionPath.StartsWith("$TTPC_EXIT") Then
+            '終了
+            tsmi.Image = QuitIcon
+        ElseIf c.ExecutionPath.StartsWith("$TTPC_CHANGE") Then
+            'シンプルモード切り替え
+            tsmi.Image = ChangeIcon
+        ElseIf c.ExecutionPath.StartsWith("$TTPC_EDIT") Then
+            '編集
+            tsmi.Image = EditIcon
+        ElseIf c.ExecutionPath.StartsWith("$TTPC_TOUCH") Then
+            'タッチメニュー
+            If SimpleMode Then
+                tsmi.Image = New Bitmap(New IO.MemoryStream(IO.File.ReadAllBytes(AppPath() & "model_simple\icon.ico")))
+            Else
+                Dim iconPath As String = AppPath() & AppConf("PREF/MODEL") & "\icon.ico"
+                tsmi.Image = New Icon(iconPath).ToBitmap()
+            End If
+        ElseIf c.ExecutionPath.StartsWith("http://") Or c.ExecutionPath.StartsWith("https://") Then
+            tsmi.Image = InternetIcon
+        Else
+            ' Only the part before the first "|" is treated as the path; the rest is
+            ' ignored for the icon. A leading "@" makes the path relative to the
+            ' extention folder under AppPath().
+            Dim checkPath As String = Trim(Split(c.ExecutionPath, "|")(0))
+            If checkPath.StartsWith("@") Then
+                '拡張
+                checkPath = Util.getFullPath(Mid(checkPath, 2), AppPath() & "extention\")
+            End If
+            If System.IO.Directory.Exists(checkPath) Then
+                'フォルダ
+                tsmi.Image = FolderIcon
+            Else
+                ' A path that does not exist and has no ":" is treated as relative and
+                ' resolved by Util.getFullPath.
+                If Not System.IO.File.Exists(checkPath) And Not checkPath.Contains(":") Then
+                    'ファイルの場合
+                    checkPath = Util.getFullPath(checkPath, "")
+                End If
+
+                If System.IO.File.Exists(checkPath) Then
+                    Try
+                        ' A failed icon lookup is only logged, and the item is added
+                        ' without an image.
+                        tsmi.Image = Icon.ExtractAssociatedIcon(checkPath).ToBitmap()
+                    Catch ex As Exception
+                        Util.log("アイコンの設定に失敗しました：" & checkPath, "")
+                    End Try
+                End If
+            End If
+        End If
+        AddHandler tsmi.Click, AddressOf MenuItemClicked
+        ' Tag holds the path, but MenuItemClicked executes the item's Text, so the
+        ' command name is what runs.
+        tsmi.Tag = c.ExecutionPath
+        ContextMenuStrip1.Items.Add(tsmi)
     End Sub
 
     Private Sub initUI(Optional ByVal MessageKey As String = "")
@@ -619,6 +644,21 @@ Public Class frmMain
         End If
 
 
+    End Sub
+
+    ''' <summary>ドラッグ開始位置と、クリック判定用のフォーム位置を取っておく</summary>
+    Private Sub frmMain_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+        If (e.Button And MouseButtons.Left) = MouseButtons.Left Then
+            mousePoint = New Point(e.X, e.Y)
+            mousePoint2 = New Point(Me.Left, Me.Top)
+        End If
+    End Sub
+
+    ''' <summary>シングルクリックの処理を止め、ダブルクリックされた座標のコマンドを AsyncTimer で実行する</summary>
+    Private Sub frmMain_MouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+        ClickTimer.Enabled = False
+        dcPoint = New Point(e.X, e.Y)
+        AsyncTimer.Enabled = True
     End Sub
 
     Private Sub ClickTimer_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ClickTimer.Tick
