@@ -228,11 +228,34 @@ static void take_copydata(Watch *w) {
     XFree(data);
 }
 
+/* When the window with the focus is hidden, Windows moves the focus and the window's control gets
+ * WM_KILLFOCUS. With no window manager X leaves the focus at PointerRoot and Mono never hears of a
+ * loss, so a hidden top-level window of this program is told it lost the focus to another window. */
+static void lose_focus(Watch *w, Window hidden) {
+    Window fw, root = DefaultRootWindow(w->d), *kids;
+    int revert, n, exists = 0;
+    XGetInputFocus(w->d, &fw, &revert);
+    if ((hidden & ~0x1FFFFFUL) != (w->hwnd & ~0x1FFFFFUL) || (fw > PointerRoot && fw != root)) return;
+    n = topwindows(w->d, &kids);
+    for (int i = 0; i < n; i++) exists |= kids[i] == hidden;
+    if (kids) XFree(kids);
+    if (!exists) return;
+    XEvent ev;
+    memset(&ev, 0, sizeof ev);
+    ev.xfocus.type = FocusOut;
+    ev.xfocus.window = hidden;
+    ev.xfocus.mode = NotifyNormal;
+    ev.xfocus.detail = NotifyNonlinear;
+    XSendEvent(w->d, hidden, False, FocusChangeMask, &ev);
+    XFlush(w->d);
+}
+
 static void *watch_loop(void *arg) {
     Watch *w = arg;
     struct pollfd pfd = { ConnectionNumber(w->d), POLLIN, 0 };
     Atom prop = XInternAtom(w->d, "_USER32_COPYDATA", False);
     XSelectInput(w->d, w->top, PropertyChangeMask);
+    XSelectInput(w->d, DefaultRootWindow(w->d), SubstructureNotifyMask);
     take_copydata(w);
     XFlush(w->d);
     while (!w->stop) {
@@ -243,6 +266,8 @@ static void *watch_loop(void *arg) {
                 post(w->d, w->hwnd, WM_HOTKEY, w->id, (long)((w->mods & 0xF) | (w->vk << 16)));
             else if (ev.type == PropertyNotify && ev.xproperty.atom == prop && ev.xproperty.state == PropertyNewValue)
                 take_copydata(w);
+            else if (ev.type == UnmapNotify)
+                lose_focus(w, ev.xunmap.window);
         }
         poll(&pfd, 1, 100);
     }
