@@ -459,8 +459,8 @@ int SendInput(int n, unsigned char *inputs, int size) {
 int ShowWindowAsync(intptr_t hwnd, int cmd) {
     Display *d = dpy();
     if (!d) return 0;
-    Window top = toplevel(d, (Window)hwnd);
-    XMapWindow(d, top);
+    XMapWindow(d, (Window)hwnd);
+    XMapWindow(d, toplevel(d, (Window)hwnd));
     XFlush(d);
     return 1;
 }
