@@ -172,6 +172,8 @@ typedef struct Watch {
     unsigned int mods, vk, xmods;
     KeyCode code;
     Display *d;
+    Window hidden[8];
+    int hidden_count;
     volatile int stop;
     pthread_t thread;
 } Watch;
@@ -230,24 +232,32 @@ static void take_copydata(Watch *w) {
 
 /* When the window with the focus is hidden, Windows moves the focus and the window's control gets
  * WM_KILLFOCUS. With no window manager X leaves the focus at PointerRoot and Mono never hears of a
- * loss, so a hidden top-level window of this program is told it lost the focus to another window. */
-static void lose_focus(Watch *w, Window hidden) {
+ * loss, so a hidden top-level window of this program is told it lost the focus to another window.
+ * It is told a moment later, with the server grabbed, and only while it still exists unmapped. */
+static void lose_focus(Watch *w) {
     Window fw, root = DefaultRootWindow(w->d), *kids;
-    int revert, n, exists = 0;
+    int revert, n, told = 0;
+    XGrabServer(w->d);
     XGetInputFocus(w->d, &fw, &revert);
-    if ((hidden & ~0x1FFFFFUL) != (w->hwnd & ~0x1FFFFFUL) || (fw > PointerRoot && fw != root)) return;
     n = topwindows(w->d, &kids);
-    for (int i = 0; i < n; i++) exists |= kids[i] == hidden;
+    for (int h = 0; h < w->hidden_count && !told && (fw <= PointerRoot || fw == root); h++)
+        for (int i = 0; i < n; i++) {
+            XWindowAttributes a;
+            if (kids[i] != w->hidden[h] || !XGetWindowAttributes(w->d, kids[i], &a) || a.map_state != IsUnmapped || a.override_redirect) continue;
+            XEvent ev;
+            memset(&ev, 0, sizeof ev);
+            ev.xfocus.type = FocusOut;
+            ev.xfocus.window = kids[i];
+            ev.xfocus.mode = NotifyNormal;
+            ev.xfocus.detail = NotifyNonlinear;
+            XSendEvent(w->d, kids[i], False, FocusChangeMask, &ev);
+            told = 1;
+            break;
+        }
     if (kids) XFree(kids);
-    if (!exists) return;
-    XEvent ev;
-    memset(&ev, 0, sizeof ev);
-    ev.xfocus.type = FocusOut;
-    ev.xfocus.window = hidden;
-    ev.xfocus.mode = NotifyNormal;
-    ev.xfocus.detail = NotifyNonlinear;
-    XSendEvent(w->d, hidden, False, FocusChangeMask, &ev);
+    XUngrabServer(w->d);
     XFlush(w->d);
+    w->hidden_count = 0;
 }
 
 static void *watch_loop(void *arg) {
@@ -266,8 +276,12 @@ static void *watch_loop(void *arg) {
                 post(w->d, w->hwnd, WM_HOTKEY, w->id, (long)((w->mods & 0xF) | (w->vk << 16)));
             else if (ev.type == PropertyNotify && ev.xproperty.atom == prop && ev.xproperty.state == PropertyNewValue)
                 take_copydata(w);
-            else if (ev.type == UnmapNotify)
-                lose_focus(w, ev.xunmap.window);
+            else if (ev.type == UnmapNotify && w->hidden_count < 8 && (ev.xunmap.window & ~0x1FFFFFUL) == (w->hwnd & ~0x1FFFFFUL))
+                w->hidden[w->hidden_count++] = ev.xunmap.window;
+        }
+        if (w->hidden_count) {
+            usleep(50000);
+            lose_focus(w);
         }
         poll(&pfd, 1, 100);
     }
