@@ -8,6 +8,7 @@ Imports 四次元スカート
 ''' (display, MONO_IOMAP, Shift-JIS locale, xdg-open stand-in).
 ''' </summary>
 Public Class SkirtTests
+    Implements IDisposable
     Private ReadOnly appDir As String = AppDomain.CurrentDomain.BaseDirectory
     Private ReadOnly work As String = Path.Combine(Path.GetTempPath(), "skirt-" & Guid.NewGuid().ToString("N"))
     Private ReadOnly store As String = Path.Combine(work, "store")
@@ -15,6 +16,10 @@ Public Class SkirtTests
     Public Sub New()
         Directory.CreateDirectory(store)
         File.Delete(Path.Combine(appDir, "4d.txt"))
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Directory.Delete(work, True)
     End Sub
 
     Private Function source(name As String) As String

@@ -227,6 +227,8 @@ Public Class LauncherTests
                                      forms.frmModelBrowser.cmdDone.PerformClick()
                                  End Sub
         chooser.Start()
+        ConfigManager.AppConf("PREF/HIDDEN_MODE") = "2"
+        ConfigManager.AppConf("PREF/HIDDEN_DELAY") = "1"
 
         forms.frmInput.invokeCommandExecuter("モデル")
 
@@ -235,6 +237,9 @@ Public Class LauncherTests
         Assert.NotSame(f, AppInitializer.f)
         Assert.Equal("よろしくね、お兄ちゃん", forms.frmOutput.txtMessage.Text)
         Assert.Equal(f.Location, AppInitializer.f.Location)
+        ' HIDDEN_MODE 2 hides the balloons once HIDDEN_DELAY has passed after the reload.
+        Assert.False(forms.frmOutput.Visible Or forms.frmInput.Visible)
+        Assert.True(AppInitializer.f.Visible)
     End Sub
 
     <Fact>
