@@ -401,12 +401,11 @@ int UpdateLayeredWindow(intptr_t hwnd, intptr_t hdcDst, int *pptDst, int *psize,
     if (top != (Window)hwnd) XResizeWindow(d, (Window)hwnd, w, h);
 
     /* Mono may give the window back its own size later: the shape keeps only the image's area. */
-    Window root, child;
+    Window child;
     int cx = 0, cy = 0;
     XTranslateCoordinates(d, (Window)hwnd, top, 0, 0, &cx, &cy, &child);
     XRectangle rect = { (short)cx, (short)cy, (unsigned short)w, (unsigned short)h };
     XShapeCombineRectangles(d, top, ShapeBounding, 0, 0, &rect, 1, ShapeSet, Unsorted);
-    (void)root;
 
     Layer *l = layers;
     while (l && l->hwnd != (Window)hwnd) l = l->next;
