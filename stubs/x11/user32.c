@@ -31,7 +31,7 @@ typedef int (*EnumProc)(intptr_t hwnd, int lParam);
 typedef struct { int dwData; int cbData; const char *lpData; } SendCopyData;      /* sender's layout */
 typedef struct { intptr_t dwData; int cbData; char *lpData; } RecvCopyData;        /* receiver's layout */
 
-static __thread Display *tdpy; /* one connection for each calling thread */
+static __thread Display *tdpy; /* one connection for each calling thread, kept for its later calls */
 
 static Display *dpy(void) {
     if (!tdpy) tdpy = XOpenDisplay(NULL);
@@ -93,7 +93,7 @@ static void post(Display *d, Window hwnd, long msg, long wParam, long lParam) {
 }
 
 intptr_t FindWindow(const char *cls, const char *name) {
-    Display *d = XOpenDisplay(NULL);
+    Display *d = dpy();
     Window *kids, found = 0;
     if (!d || !name) return 0;
     int n = topwindows(d, &kids);
@@ -103,16 +103,14 @@ intptr_t FindWindow(const char *cls, const char *name) {
         free(t);
     }
     if (kids) XFree(kids);
-    XCloseDisplay(d);
     return (intptr_t)found;
 }
 
 int EnumWindows(EnumProc proc, int lParam) {
-    Display *d = XOpenDisplay(NULL);
+    Display *d = dpy();
     Window *kids;
     if (!d) return 0;
     int n = topwindows(d, &kids);
-    XCloseDisplay(d);
     for (int i = 0; i < n; i++)
         if (!proc((intptr_t)kids[i], lParam)) break;
     if (kids) XFree(kids);
@@ -121,7 +119,7 @@ int EnumWindows(EnumProc proc, int lParam) {
 
 /* WM_GETTEXTLENGTH and WM_GETTEXT on a window's title, in UTF-8 bytes. */
 intptr_t SendMessageA(int hwnd, int msg, int wParam, char *lParam) {
-    Display *d = XOpenDisplay(NULL);
+    Display *d = dpy();
     intptr_t ret = 0;
     if (!d) return 0;
     char *t = title(d, (Window)(unsigned int)hwnd);
@@ -134,14 +132,13 @@ intptr_t SendMessageA(int hwnd, int msg, int wParam, char *lParam) {
         lParam[ret] = 0;
     }
     free(t);
-    XCloseDisplay(d);
     return ret;
 }
 
 /* WM_COPYDATA: the text is set on the target window and waited for until the receiver takes it. */
 intptr_t SendMessage(intptr_t hwnd, int msg, int wParam, SendCopyData *cds) {
     if (msg != WM_COPYDATA || !cds || !cds->lpData) return 0;
-    Display *d = XOpenDisplay(NULL);
+    Display *d = dpy();
     if (!d) return 0;
     Atom prop = XInternAtom(d, "_USER32_COPYDATA", False);
     XChangeProperty(d, (Window)hwnd, prop, XInternAtom(d, "UTF8_STRING", False), 8, PropModeReplace,
@@ -159,7 +156,6 @@ intptr_t SendMessage(intptr_t hwnd, int msg, int wParam, SendCopyData *cds) {
         if (type == None) taken = 1;
         else usleep(10000);
     }
-    XCloseDisplay(d);
     return taken;
 }
 
