@@ -256,6 +256,16 @@ static void lose_focus(Watch *w) {
     w->hidden_count = 0;
 }
 
+/* While the hotkey's key is held, its grab brings every key event here, the modifiers' releases
+ * among them. Windows takes only the hotkey's own key press, so each other key event goes on to
+ * the window with the keyboard, so that its program sees the keys as they are. */
+static void pass_key(Watch *w, XEvent *ev) {
+    ev->xkey.window = ev->xkey.subwindow ? ev->xkey.subwindow : ev->xkey.root;
+    ev->xkey.subwindow = None;
+    XSendEvent(w->d, InputFocus, True, ev->type == KeyPress ? KeyPressMask : KeyReleaseMask, ev);
+    XFlush(w->d);
+}
+
 static void *watch_loop(void *arg) {
     Watch *w = arg;
     struct pollfd pfd = { ConnectionNumber(w->d), POLLIN, 0 };
@@ -270,6 +280,8 @@ static void *watch_loop(void *arg) {
             XNextEvent(w->d, &ev);
             if (ev.type == KeyPress && ev.xkey.keycode == w->code)
                 post(w->d, w->hwnd, WM_HOTKEY, w->id, (long)((w->mods & 0xF) | (w->vk << 16)));
+            else if (ev.type == KeyPress || ev.type == KeyRelease)
+                pass_key(w, &ev);
             else if (ev.type == PropertyNotify && ev.xproperty.atom == prop && ev.xproperty.state == PropertyNewValue)
                 take_copydata(w);
             else if (ev.type == UnmapNotify && w->hidden_count < 8 && (ev.xunmap.window & ~0x1FFFFFUL) == (w->hwnd & ~0x1FFFFFUL))
