@@ -220,18 +220,29 @@ Public Class LauncherTests
             Next
         End If
         Dim f As frmMain = start()
+        Dim listed As String() = {}
         Dim chooser As New Timer With {.Interval = 300}
         AddHandler chooser.Tick, Sub()
                                      chooser.Stop()
+                                     listed = forms.frmModelBrowser.cboModelName.Items.Cast(Of String).ToArray()
                                      forms.frmModelBrowser.cboModelName.SelectedItem = "model2"
                                      forms.frmModelBrowser.cmdDone.PerformClick()
                                  End Sub
+        Dim closer As New Timer With {.Interval = 300}
+        AddHandler closer.Tick, Sub()
+                                    closer.Stop()
+                                    forms.frmModelBrowser.Close()
+                                End Sub
+        ' The first opening is closed with the close box; the second chooses.
+        closer.Start()
+        forms.frmInput.invokeCommandExecuter("モデル")
         chooser.Start()
         ConfigManager.AppConf("PREF/HIDDEN_MODE") = "2"
         ConfigManager.AppConf("PREF/HIDDEN_DELAY") = "1"
 
         forms.frmInput.invokeCommandExecuter("モデル")
 
+        Assert.Equal(ConfigManager.getModelNames(), listed)
         Assert.Equal("model2", ConfigManager.AppConf("PREF/MODEL"))
         Assert.Contains("PREF/MODEL" & vbTab & "model2", File.ReadAllText(Path.Combine(appDir, "config.txt"), System.Text.Encoding.Default))
         Assert.NotSame(f, AppInitializer.f)

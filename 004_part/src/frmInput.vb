@@ -158,6 +158,8 @@ Public Class frmInput
             Case "CMD/モデル"
                 txtCommand.Text = ""
                 showReply(result)
+                ' getModelName adds the names to the list of the same instance at each opening.
+                frmModelBrowser.cboModelName.Items.Clear()
                 Dim modelName As String = frmModelBrowser.getModelName()
                 If modelName <> "" Then
                     ' いもうとメーカー終了時と同じく位置を保ったまま読み込み直す
