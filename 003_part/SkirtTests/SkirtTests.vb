@@ -132,6 +132,17 @@ Public Class SkirtTests
         Finally
             p.Kill()
         End Try
+
+        ' The same source given relative to the folder a user starts the tool from.
+        Dim here As String = Environment.CurrentDirectory
+        Environment.CurrentDirectory = store
+        p = run("in.txt")
+        Try
+            Assert.False(p.WaitForExit(4000))
+        Finally
+            If Not p.HasExited Then p.Kill()
+            Environment.CurrentDirectory = here
+        End Try
     End Sub
 
     <Fact>

@@ -45,9 +45,9 @@ Module modMain
 
             copyTo = TargetPath & fileName
 
-            ' Exact, case-sensitive match; End stops the run, skipping later items while earlier
-            ' ones stay done.
-            If target = copyTo Then
+            ' Exact, case-sensitive match of the source's full path, as given relative or full;
+            ' End stops the run, skipping later items while earlier ones stay done.
+            If IO.Path.GetFullPath(target) = copyTo Then
                 MsgBox("同じ場所にはコピーできません。処理を終了します", MsgBoxStyle.Information)
                 End
             Else
