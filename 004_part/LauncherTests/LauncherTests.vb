@@ -82,7 +82,15 @@ Public Class LauncherTests
 
     <Fact>
     Public Sub StartsInModelModeWithTitleBalloonsAndMenu()
-        Dim f As frmMain = start()
+        Dim rows As String = Path.Combine(appDir, "model", "model.conf")
+        Dim shipped As String = File.ReadAllText(rows, System.Text.Encoding.Default)
+        File.AppendAllText(rows, "ねむい" & vbTab & "main.png" & vbCrLf, System.Text.Encoding.Default)
+        Dim f As frmMain
+        Try
+            f = start()
+        Finally
+            File.WriteAllText(rows, shipped, System.Text.Encoding.Default)
+        End Try
 
         Assert.Equal("IMOUTOMAIN_いもうと", f.Text)
         Assert.True(f.Visible And forms.frmInput.Visible And forms.frmOutput.Visible)
@@ -91,6 +99,8 @@ Public Class LauncherTests
         Assert.Equal({"設定", "モデル", "タッチ", "表示切替", "開く", "隠れる", "終了"}, items)
         Assert.IsType(Of ToolStripSeparator)(f.ContextMenuStrip1.Items(4))
         Assert.Same(f.EditIcon, f.ContextMenuStrip1.Items(0).Image)
+        ' A row of two columns loads, with no message.
+        Assert.Equal("main.png", ConfigManager.getModelData("ねむい").Image)
     End Sub
 
     <Fact>
@@ -127,16 +137,19 @@ Public Class LauncherTests
         addCommand("前", "@args.sh|first <EXECARG> last")
         addCommand("後", "@args.sh|appended")
         addCommand("空", "@args.sh|empty <EXECARG>")
+        addCommand("逃", "@args.sh|escaped <EXECARG_ESC>")
 
         CommandExecuter.execute("前|a|b")
         CommandExecuter.execute("後|x")
         CommandExecuter.execute("空")
+        CommandExecuter.execute("逃|a b&c")
 
         Dim written = Function(name As String) File.Exists(Path.Combine(work, name)) AndAlso File.ReadAllText(Path.Combine(work, name)).EndsWith(vbLf)
-        Assert.True(pump(Function() written("first") And written("appended") And written("empty")))
+        Assert.True(pump(Function() written("first") And written("appended") And written("empty") And written("escaped")))
         Assert.Equal("first a|b last", File.ReadAllText(Path.Combine(work, "first")).Trim())
         Assert.Equal("appended x", File.ReadAllText(Path.Combine(work, "appended")).Trim())
         Assert.Equal("empty", File.ReadAllText(Path.Combine(work, "empty")).Trim())
+        Assert.Equal("escaped a+b%26c", File.ReadAllText(Path.Combine(work, "escaped")).Trim())
     End Sub
 
     <Fact>

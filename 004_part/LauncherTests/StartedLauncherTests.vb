@@ -44,13 +44,13 @@ Public Class StartedLauncherTests
         Return p
     End Function
 
-    Private Function window() As IntPtr
+    Private Function window(Optional title As String = "IMOUTOMAIN_べつのいもうと") As IntPtr
         Dim limit As Date = Now.AddSeconds(20)
-        Do While FindWindow(Nothing, "IMOUTOMAIN_べつのいもうと") = IntPtr.Zero And Now < limit
+        Do While FindWindow(Nothing, title) = IntPtr.Zero And Now < limit
             Threading.Thread.Sleep(100)
         Loop
         Threading.Thread.Sleep(500)
-        Return FindWindow(Nothing, "IMOUTOMAIN_べつのいもうと")
+        Return FindWindow(Nothing, title)
     End Function
 
     Private Shared Sub send(hWnd As IntPtr, text As String)
@@ -93,5 +93,16 @@ Public Class StartedLauncherTests
         Dim received As Integer = log.IndexOf("リスナがメッセージを受信しました：$TTPC_LAUNCHED")
         Assert.True(received > 0)
         Assert.Contains("開始：frmMain.doHotkeyAction", log.Substring(received))
+    End Sub
+
+    <Fact>
+    Public Sub StartWithoutAModelReportsItAndWaitsForOK()
+        For Each model As String In Directory.GetDirectories(folder)
+            IO.File.Delete(Path.Combine(model, "main.png"))
+        Next
+        Dim p As Object = launch()
+
+        Assert.NotEqual(IntPtr.Zero, window("いもうとランチャー モデル読み込み失敗"))
+        Assert.False(p.HasExited)
     End Sub
 End Class

@@ -201,14 +201,15 @@ Module CommandExecuter
                         End If
 
 
-                        ' Only the first "<EXECARG>" is replaced, because the count is 1. For
-                        ' example, the path "notepad.exe|<EXECARG>" with the input "memo|a.txt"
-                        ' gives the arguments "a.txt". Without a placeholder, the user's arguments
-                        ' go at the end after one space.
+                        ' "<EXECARG>" takes the user's arguments as typed and "<EXECARG_ESC>" takes
+                        ' them URL-encoded. For example, the path "notepad.exe|<EXECARG>" with the
+                        ' input "memo|a.txt" gives the arguments "a.txt". Without a placeholder,
+                        ' the user's arguments go at the end after one space.
                         If args <> "" Then
-                            If InStr(.Arguments, "<EXECARG>") > 0 Then
+                            If InStr(.Arguments, "<EXECARG>") > 0 Or InStr(.Arguments, "<EXECARG_ESC>") > 0 Then
 
                                 .Arguments = Replace(.Arguments, "<EXECARG>", args, 1)
+                                .Arguments = Replace(.Arguments, "<EXECARG_ESC>", System.Web.HttpUtility.UrlEncode(args), 1)
                                 log("フォームで引数があったため指定位置に追加しました：" & .Arguments)
 
                             Else
@@ -220,7 +221,7 @@ Module CommandExecuter
 
                         Else
 
-                            ' With no user arguments, the first of each placeholder is removed so
+                            ' With no user arguments, each placeholder is removed so
                             ' it is not passed on as literal text.
                             .Arguments = Replace(.Arguments, "<EXECARG>", "", 1)
                             .Arguments = Replace(.Arguments, "<EXECARG_ESC>", "", 1)

@@ -226,7 +226,13 @@ Module ConfigManager
 
         ModelResponse = New ArrayList()
         ModelConf = New Hashtable()
+        If Images IsNot Nothing Then
+            For Each img As Bitmap In Images.Values
+                img.Dispose()
+            Next
+        End If
         Images = New Hashtable()
+        MediaList.Clear()
         AreaConf = New Hashtable()
         Dim resPath As String = AppPath()
 
@@ -237,6 +243,13 @@ Module ConfigManager
             Dim resNamesArr As String() = ConfigManager.getModelNames()
             Dim f As Boolean = False
             Dim i As Integer
+
+            If resNamesArr Is Nothing Then
+                MessageBox.Show("モデルが見つかりません。プログラムを終了します", "いもうとランチャー モデル読み込み失敗")
+                initLogger(True)
+                log("モデルフォルダが見つかりませんでした", "")
+                End
+            End If
 
             For i = 0 To UBound(resNamesArr)
                 If resNamesArr(i) = AppConf("PREF/MODEL") Then
@@ -283,13 +296,13 @@ Module ConfigManager
                     AreaConf(wkArr(0)) = wk
                 Else
                     Dim data As ModelData
-                    ' Rows with fewer than five columns get the range 1..9 and no voice. Five
-                    ' columns add the range, and six add the clip file. Columns past the sixth are
-                    ' ignored.
+                    ' Rows with fewer than five columns get the range 1..9 and no voice, and a row
+                    ' of two columns no message. Five columns add the range, and six add the clip
+                    ' file. Columns past the sixth are ignored.
                     If wkArr.Length < 5 Then
                         data.Action = wkArr(0)
                         data.Image = wkArr(1)
-                        data.Message = wkArr(2)
+                        data.Message = If(wkArr.Length > 2, wkArr(2), "")
                         data.DereMin = 1
                         data.TsunMax = 9
                         data.VoiceFile = ""

@@ -509,7 +509,9 @@ Public Class frmMain
                     Try
                         ' A failed icon lookup is only logged, and the item is added
                         ' without an image.
-                        tsmi.Image = Icon.ExtractAssociatedIcon(checkPath).ToBitmap()
+                        Using ico As Icon = Icon.ExtractAssociatedIcon(checkPath)
+                            tsmi.Image = ico.ToBitmap()
+                        End Using
                     Catch ex As Exception
                         Util.log("アイコンの設定に失敗しました：" & checkPath, "")
                     End Try
@@ -909,7 +911,9 @@ Public Class frmMain
                 End If
             Else
                 'ファイル
-                children(idx).Image = Icon.ExtractAssociatedIcon(itemPath).ToBitmap()
+                Using ico As Icon = Icon.ExtractAssociatedIcon(itemPath)
+                    children(idx).Image = ico.ToBitmap()
+                End Using
                 AddHandler children(idx).Click, AddressOf StartMenuItemClicked
             End If
             idx += 1

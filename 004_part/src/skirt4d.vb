@@ -82,7 +82,9 @@ Public Class skirt4d
 
                     Try
                         '同じキーの追加は1度だけ
-                        ImageList1.Images.Add(item.Key, Icon.ExtractAssociatedIcon(item.Key).ToBitmap)
+                        Using ico As Icon = Icon.ExtractAssociatedIcon(item.Key)
+                            ImageList1.Images.Add(item.Key, ico.ToBitmap)
+                        End Using
                         lvi.ImageKey = item.Key
                     Catch ex As Exception
                         log("アイコンの設定に失敗しました：" & item.Key)
