@@ -94,6 +94,11 @@ Module ConfigManager
 		Call Util.startOf(THIS & "initModelData")
 		ModelResponse = New ArrayList
 		ModelConf = New Hashtable
+		If Images IsNot Nothing Then
+			For Each img As System.Drawing.Bitmap In Images.Values
+				img.Dispose()
+			Next
+		End If
 		Images = New Hashtable
 		AreaConf = New ArrayList
 		' モデル情報コンフィグを読み込み
@@ -126,7 +131,7 @@ Module ConfigManager
 					' adds a voice file name.
 					If data.Length < 5 Then
 						' 初期呼応デフォルト
-						ModelResponse.Add(New ModelData() With {.Action = data(0), .Image = data(1), .Message = data(2), .Dere = 1, .Tsun = 9, .VoiceFile = ""})
+						ModelResponse.Add(New ModelData() With {.Action = data(0), .Image = data(1), .Message = If(data.Length > 2, data(2), ""), .Dere = 1, .Tsun = 9, .VoiceFile = ""})
 					ElseIf data.Length = 5
 						' 感度・ツンクラあり
 						ModelResponse.Add(New ModelData() With {.Action = data(0), .Image = data(1), .Message = data(2), .Dere = data(3), .Tsun = data(4), .VoiceFile = ""})
