@@ -22,13 +22,13 @@ Public Class frmListView
 
         Me.Left = AppInitializer.f.Left + ConfigManager.AppConf.Item("PREF/TOUCH_LEFT")
         Me.Show()
-        Dim loopbreake As Long
+        Dim slideStep As Long
         ' Falls with a growing step (5, 10, 15…). Starting at -100 with target 0, Top goes -95,
         ' -85, -70, -50, -25, 5. The next loop then backs up 5 at a time, and Top is finally set
         ' to the exact target.
         While Me.Top <= TargetTop
-            loopbreake += 5
-            Me.Top = Me.Top + loopbreake
+            slideStep += 5
+            Me.Top = Me.Top + slideStep
             Application.DoEvents()
             Thread.Sleep(1)
         End While
@@ -225,11 +225,11 @@ Public Class frmListView
     Private Sub HideTimer_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles HideTimer.Tick
         HideTimer.Enabled = False
 
-        Dim loopbreake As Long
+        Dim slideStep As Long
         ' Rises with a growing step, then snaps to exactly -Height before closing.
         While Me.Top > Me.Height * -1
-            loopbreake += 5
-            Me.Top = Me.Top - loopbreake
+            slideStep += 5
+            Me.Top = Me.Top - slideStep
             Application.DoEvents()
             Thread.Sleep(1)
         End While

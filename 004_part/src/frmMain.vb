@@ -1364,7 +1364,7 @@ Public Class frmMain
     <StructLayoutAttribute(LayoutKind.Sequential, Size:=28)> _
     Private Structure INPUT
         Dim type As Int32
-        Dim ki As MOUSEINPUT
+        Dim mi As MOUSEINPUT
     End Structure
 
     <DllImport("user32.dll", CharSet:=CharSet.Auto)> _
@@ -1381,20 +1381,20 @@ Public Class frmMain
         ' Without MOUSEEVENTF_MOVE, dx and dy are ignored, so both down and up happen at the
         ' current cursor position.
         inp(0).type = 0 '0 : INPUT_MOUSE (マウスイベント)
-        inp(0).ki.dx = 0
-        inp(0).ki.dy = 0
-        inp(0).ki.mouseData = 0
-        inp(0).ki.dwFlags = &H2 'MOUSEEVENTF_LEFTDOWN
-        inp(0).ki.time = 0
-        inp(0).ki.dwExtraInfo = IntPtr.Zero
+        inp(0).mi.dx = 0
+        inp(0).mi.dy = 0
+        inp(0).mi.mouseData = 0
+        inp(0).mi.dwFlags = &H2 'MOUSEEVENTF_LEFTDOWN
+        inp(0).mi.time = 0
+        inp(0).mi.dwExtraInfo = IntPtr.Zero
 
         inp(1).type = 0 '0 : INPUT_MOUSE (マウスイベント)
-        inp(1).ki.dx = 0
-        inp(1).ki.dy = 0
-        inp(1).ki.mouseData = 0
-        inp(1).ki.dwFlags = &H4 'MOUSEEVENTF_LEFTUP
-        inp(1).ki.time = 0
-        inp(1).ki.dwExtraInfo = IntPtr.Zero
+        inp(1).mi.dx = 0
+        inp(1).mi.dy = 0
+        inp(1).mi.mouseData = 0
+        inp(1).mi.dwFlags = &H4 'MOUSEEVENTF_LEFTUP
+        inp(1).mi.time = 0
+        inp(1).mi.dwExtraInfo = IntPtr.Zero
         SendInput(inp.Length(), inp, Marshal.SizeOf(GetType(INPUT)))
     End Sub
 

@@ -164,12 +164,11 @@ Public Class skirt4d
         ' the copy shows.
         Me.Hide()
         Dim targetPath As String = ""
-        Dim use_ext_folder As Boolean = True
+        Dim use_skirt_folder As Boolean = True
         If optExtention.Checked = True Then
             ' 拡張機能フォルダ
             targetPath = AppPath() & "extention\"
-            ' The flag is True only for the skirt folder and selects the "///" prefix below.
-            use_ext_folder = False
+            use_skirt_folder = False
         Else
             ' スカート
             targetPath = AppConf("PREF/SKIRTPATH")
@@ -195,7 +194,7 @@ Public Class skirt4d
 
 
             If AppConf("PREF/SKIRTREGSHORTCUT") = "1" Then
-                If use_ext_folder = True Then
+                If use_skirt_folder = True Then
                     ' Continuing the example, D:\skirt\tools\x\run.exe becomes ///tools\x\run.exe,
                     ' which FromShortCutPath turns back into the full path.
                     shortcut_path = shortcut_path.Replace(targetPath, "///")
