@@ -73,7 +73,6 @@ Public Class frmMain
     ''' </summary>
     Private Function disp_hwnd(ByVal hwnd As IntPtr, ByVal lParam As Integer) As Boolean
         Dim nLeng As Integer
-        Dim nRtn As Integer
         Dim strTitle As StringBuilder
         ' ウィンドウタイトル長取得
         nLeng = SendMessageInt(hwnd, WM_GETTEXTLENGTH, 0, 0)
@@ -82,7 +81,7 @@ Public Class frmMain
         strTitle = New StringBuilder("", nLeng + 1)
 
         ' ウィンドウタイトル取得
-        nRtn = SendMessageStr(hwnd, WM_GETTEXT, nLeng + 1, strTitle)
+        SendMessageStr(hwnd, WM_GETTEXT, nLeng + 1, strTitle)
 
         Dim windowName As String
         windowName = strTitle.ToString()

@@ -43,10 +43,9 @@ Module modMain
         ' With two or more arguments, the first is the name without prefix and the second is the
         ' message. It sends once and exits without a window, and extra arguments are ignored.
         If CmdArgs.Length >= 2 Then
-            Dim openedWindowName As String = ""
             ' The result is not checked, so a command-line send reports nothing when the target is
             ' missing.
-            openedWindowName = talkToImouto(CmdArgs(0), CmdArgs(1))
+            talkToImouto(CmdArgs(0), CmdArgs(1))
 
         Else
             Application.EnableVisualStyles()
@@ -63,7 +62,6 @@ Module modMain
     ''' message.
     ''' </summary>
     Public Function talkToImouto(ByVal name As String, ByVal msg As String) As String
-        Dim result As Integer = 0
         'メッセージを送るウィンドウのハンドルを取得する
         Dim hWnd As Integer = FindWindow(Nothing, "IMOUTOMAIN_" & name)
         If hWnd = 0 Then
@@ -73,18 +71,15 @@ Module modMain
             Dim data() As Byte
 
             'メッセージが空でない場合、メッセージを送信する
-            Dim ec As System.Text.Encoding = System.Text.Encoding.Default
-            data = ec.GetBytes(msg)
-            Dim i As Integer = data.Length
+            data = System.Text.Encoding.Default.GetBytes(msg)
 
             cd.dwData = 0
             cd.lpData = msg
             ' cbData counts the bytes in the system default encoding plus one for the terminating
             ' null. For example, "abc" gives 3 bytes, so cbData is 4.
-            cd.cbData = i + 1
+            cd.cbData = data.Length + 1
 
-            ' The return value is stored but never used.
-            result = SendMessage(hWnd, WM_COPYDATA, 0, cd)
+            SendMessage(hWnd, WM_COPYDATA, 0, cd)
             talkToImouto = ""
         Else
             talkToImouto = MSG_EMPTY

@@ -47,13 +47,12 @@ Module AppInitializer
             Dim cds As New COPYDATASTRUCT
             Dim s As String = "$TTPC_LAUNCHED"
             Dim msg As Byte() = Encoding.Default.GetBytes(s)
-            Dim msglen As Integer = msg.Length
 
             cds.dwData = 0
             cds.lpData = s
             ' The size is the message's byte count in the system default encoding plus one for a
             ' trailing null.
-            cds.cbData = msglen + 1
+            cds.cbData = msg.Length + 1
             ' SendMessage waits until the running copy has handled the message, and then this copy
             ' ends before any logging or settings are set up.
             SendMessage(hWndFind, WM_COPYDATA, 0, cds)

@@ -167,10 +167,6 @@ Module CommandExecuter
                     'その他、実行コマンドがセットされているものとして処理する
                     log("登録コマンドとして処理します")
 
-                    Dim cmdret As String = ""
-                    Dim cmdstr As String = ""
-
-
                     Dim psi As New ProcessStartInfo()
 
                     With psi

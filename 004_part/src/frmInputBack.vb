@@ -124,7 +124,7 @@ Public Class frmInputBack
             blend.AlphaFormat = AC_SRC_ALPHA
 
             '// Windowを更新する
-            Dim result As Boolean = UpdateLayeredWindow(Handle, dcTo, Location, New Size(srcBitmap.Width, srcBitmap.Height), hFromDC, New Point(0, 0), 0, blend, ULW_ALPHA)
+            UpdateLayeredWindow(Handle, dcTo, Location, New Size(srcBitmap.Width, srcBitmap.Height), hFromDC, New Point(0, 0), 0, blend, ULW_ALPHA)
         Finally
             ' The old bitmap is selected back before hBmp is deleted, because GDI will not delete
             ' a bitmap still selected into a DC.

@@ -298,8 +298,7 @@ Public Class frmMain
                 doHotkeyAction()
             End If
         ElseIf m.Msg = WM_COPYDATA Then
-            Dim cds As New COPYDATASTRUCT
-            Dim strMsg As String = CType(m.GetLParam(cds.GetType()), COPYDATASTRUCT).lpData
+            Dim strMsg As String = CType(m.GetLParam(GetType(COPYDATASTRUCT)), COPYDATASTRUCT).lpData
             Util.log("リスナがメッセージを受信しました：" & strMsg, "")
             ' "$TTPC_FOCUS" and "$TTPC_LAUNCHED" are control words; any other received text is run
             ' as a command.
@@ -356,7 +355,6 @@ Public Class frmMain
 
         '呼び出しコードで必要 
         Util.startOf("frmMain.New")
-        Dim time As Integer = Environment.TickCount()
         InitializeComponent()
 
         '完全に隠す場合
@@ -1099,12 +1097,11 @@ Public Class frmMain
     End Sub
 
     ''' <summary>指定の画像で透過処理する</summary>
-    Public Sub [setBackground](ByRef srcBitmap As Bitmap)
+    Public Sub setBackground(ByRef srcBitmap As Bitmap)
         Dim screenDc As IntPtr = GetDC(IntPtr.Zero)
         Dim memDc As IntPtr = CreateCompatibleDC(screenDc)
         Dim bmp As IntPtr = IntPtr.Zero
         Dim oldBmp As IntPtr = IntPtr.Zero
-        Dim result As Boolean
 
         Try
             ' Color.FromArgb(0) is fully transparent black, so pixels with alpha 0 stay
@@ -1128,7 +1125,7 @@ Public Class frmMain
 
             ' The window is placed at its current Location and resized to the bitmap. crKey is
             ' ignored because only ULW_ALPHA is passed.
-            result = UpdateLayeredWindow(Me.Handle, screenDc, Me.Location, New Size(srcBitmap.Width, srcBitmap.Height), memDc, New Point(0, 0), 0, blend, ULW_ALPHA)
+            UpdateLayeredWindow(Me.Handle, screenDc, Me.Location, New Size(srcBitmap.Width, srcBitmap.Height), memDc, New Point(0, 0), 0, blend, ULW_ALPHA)
 
         Finally
             ReleaseDC(IntPtr.Zero, screenDc)

@@ -259,11 +259,9 @@ Public Class skirt4d
                 Next
             Else
                 ' ディレクトリの場合
-                Dim cnt As Integer = 0
                 ' If listing fails, the catch logs it and returns what was collected, usually
                 ' nothing.
                 Dim files() As String = IO.Directory.GetFiles(path, "*", IO.SearchOption.AllDirectories)
-                Dim bs As Integer = UBound(files)
                 For Each aFile In files
 
                     For Each ext In extentions
@@ -273,7 +271,6 @@ Public Class skirt4d
                         End If
                     Next
 
-                    cnt += 1
                     ' Keeps the UI responsive while a large tree is scanned.
                     Application.DoEvents()
                 Next
