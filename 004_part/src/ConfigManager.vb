@@ -332,7 +332,7 @@ Module ConfigManager
                         ' Images are keyed by the trimmed file name, so rows sharing an image
                         ' share one entry. A missing or unreadable image closes the file and ends
                         ' the program.
-                        Images(Trim(wkArr(1))) = New Bitmap(New IO.MemoryStream(IO.File.ReadAllBytes(resPath & Trim(wkArr(1)))))
+                        Images(Trim(wkArr(1))) = Util.loadBitmap(resPath & Trim(wkArr(1)))
                     Catch e As Exception
                         oSR.Close()
                         MessageBox.Show("画像ファイル""" & Trim(wkArr(1)) & """が読み込めません。プログラムを終了します", "いもうとランチャー モデル読み込み失敗")
@@ -365,20 +365,20 @@ Module ConfigManager
         oSR.Close()
 
         Try
-            Images("main.png") = New Bitmap(New IO.MemoryStream(IO.File.ReadAllBytes(resPath & "main.png")))
+            Images("main.png") = Util.loadBitmap(resPath & "main.png")
             If Not SimpleMode Then
                 ' Simple mode needs only main.png. The other three images are loaded in full mode,
                 ' with .png tried before .gif for the balloons.
-                Images("eyes_closed.png") = New Bitmap(New IO.MemoryStream(IO.File.ReadAllBytes(resPath & "eyes_closed.png")))
+                Images("eyes_closed.png") = Util.loadBitmap(resPath & "eyes_closed.png")
                 If System.IO.File.Exists(resPath & "balloon_user.png") Then
-                    Images("balloon_user.png") = New Bitmap(New IO.MemoryStream(IO.File.ReadAllBytes(resPath & "balloon_user.png")))
+                    Images("balloon_user.png") = Util.loadBitmap(resPath & "balloon_user.png")
                 Else
-                    Images("balloon_user.png") = New Bitmap(New IO.MemoryStream(IO.File.ReadAllBytes(resPath & "balloon_user.gif")))
+                    Images("balloon_user.png") = Util.loadBitmap(resPath & "balloon_user.gif")
                 End If
                 If System.IO.File.Exists(resPath & "balloon_model.png") Then
-                    Images("balloon_model.png") = New Bitmap(New IO.MemoryStream(IO.File.ReadAllBytes(resPath & "balloon_model.png")))
+                    Images("balloon_model.png") = Util.loadBitmap(resPath & "balloon_model.png")
                 Else
-                    Images("balloon_model.png") = New Bitmap(New IO.MemoryStream(IO.File.ReadAllBytes(resPath & "balloon_model.gif")))
+                    Images("balloon_model.png") = Util.loadBitmap(resPath & "balloon_model.gif")
                 End If
             End If
         Catch e As Exception

@@ -37,6 +37,14 @@ Module Util
         Return buf
     End Function
 
+    ''' <summary>
+    ''' 画像ファイルを読み込む。Mono の Bitmap はファイルを自分で開くため \ 区切りのパスを解けず、
+    ''' 中身を IO.File で読んでから渡す
+    ''' </summary>
+    Public Function loadBitmap(ByVal path As String) As Bitmap
+        Return New Bitmap(New IO.MemoryStream(IO.File.ReadAllBytes(path)))
+    End Function
+
     ''' <summary>0 から n-1 までの乱数</summary>
     Public Function getRandom(ByVal n As Integer) As Integer
         Return rnd.Next(n)

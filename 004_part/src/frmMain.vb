@@ -476,7 +476,7 @@ Public Class frmMain
         ElseIf c.ExecutionPath.StartsWith("$TTPC_TOUCH") Then
             'タッチメニュー
             If SimpleMode Then
-                tsmi.Image = New Bitmap(New IO.MemoryStream(IO.File.ReadAllBytes(AppPath() & "model_simple\icon.ico")))
+                tsmi.Image = Util.loadBitmap(AppPath() & "model_simple\icon.ico")
             Else
                 Dim iconPath As String = AppPath() & AppConf("PREF/MODEL") & "\icon.ico"
                 tsmi.Image = New Icon(iconPath).ToBitmap()

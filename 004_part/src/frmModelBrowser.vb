@@ -33,7 +33,7 @@ Public Class frmModelBrowser
 
     Private Function setImageToPic(mn As String) As Boolean
         Try
-            picModel.Image = New Bitmap(New IO.MemoryStream(IO.File.ReadAllBytes(Util.AppPath + mn + "\main.png")))
+            picModel.Image = Util.loadBitmap(Util.AppPath + mn + "\main.png")
             picModel.Height = picModel.Image.Height
             picModel.Width = picModel.Image.Width
             Return True
